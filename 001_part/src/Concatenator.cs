@@ -9,4 +9,14 @@ internal partial struct Concatenator
         // Forwards d unchanged to Concat.
         Concat(d);
     }
+
+    /// <summary>
+    /// The text concatenated so far.
+    /// </summary>
+    public static string Concatenated = "";
+
+    static void Concat(int d)
+    {
+        Concatenated += d.ToString(System.Globalization.CultureInfo.InvariantCulture);
+    }
 }
