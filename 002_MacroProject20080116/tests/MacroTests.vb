@@ -5,15 +5,11 @@
 Public Class MacroTests
     Implements IDisposable
 
-    Private ReadOnly host As New _Startup
+    Private host As _Startup
 
     Private Function Start(ByVal solution As String) As Site
         Dim site As New Site(solution)
-        host.SetSite(site)
-        host.SetTitle("Macro tests")
-        host.SetHandle(0)
-        host.PushVBHostIntoLibrary()
-        host.Startup()
+        host = StartProject(site)
         Return site
     End Function
 
@@ -93,6 +89,6 @@ Public Class MacroTests
         Assert.Null(HostServices.VBHost.GetParentWindow())
         host.SetHandle(42)
         Assert.Equal(New IntPtr(42), HostServices.VBHost.GetParentWindow().Handle)
-        Assert.Equal("Macro tests", HostServices.VBHost.GetWindowTitle())
+        Assert.Equal("Macro host", HostServices.VBHost.GetWindowTitle())
     End Sub
 End Class

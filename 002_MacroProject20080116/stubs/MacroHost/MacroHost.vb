@@ -8,15 +8,23 @@ Public Module MacroHost
             Console.Error.WriteLine("Usage: MacroHost.exe <solution path> <ReloadProjects|StopBuild|StopDebugging> [argument]")
             Environment.Exit(2)
         End If
+        Dim host As _Startup = StartProject(New Site(args(0)))
+        RunMacro(args(1), If(args.Length > 2, args(2), ""))
+        host.Shutdown()
+    End Sub
+
+    ''' <summary>
+    ''' Creates the macro project's _Startup and starts it on the site, as the runtime does.
+    ''' </summary>
+    Public Function StartProject(ByVal site As Site) As _Startup
         Dim host As New _Startup
-        host.SetSite(New Site(args(0)))
+        host.SetSite(site)
         host.SetTitle("Macro host")
         host.SetHandle(0)
         host.PushVBHostIntoLibrary()
         host.Startup()
-        RunMacro(args(1), If(args.Length > 2, args(2), ""))
-        host.Shutdown()
-    End Sub
+        Return host
+    End Function
 
     ''' <summary>
     ''' Runs the macro on an STA thread of its own and waits for it. Returns False when the macro's
