@@ -28,9 +28,9 @@ Public Module Macros
             msg += " resulting in " & afxProjects.Length & " more dialogs...)"
             dtr = MsgBox(msg, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.MsgBoxSetForeground, "CMake - Automatically reload and build?")
             If dtr = vbYes Or dtr = vbNo Then
-              ' Close(True) saves before closing. The solution is reopened by the path captured
-              ' earlier.
-              DTE.Solution.Close(True)
+              ' Close(False) closes without saving, so the regenerated files on disk are kept.
+              ' The solution is reopened by the path captured earlier.
+              DTE.Solution.Close(False)
               DTE.Solution.Open(sln)
               If dtr = vbYes Then
                 ' Only Yes rebuilds; No stops after the reload.

@@ -39,8 +39,8 @@ Public Class MacroTests
     End Function
 
     <Theory>
-    <InlineData(DialogResult.Yes, "Solution.Close(True)|Solution.Open(/tmp/a.sln)|ExecuteCommand(Build.BuildSolution)")>
-    <InlineData(DialogResult.No, "Solution.Close(True)|Solution.Open(/tmp/a.sln)")>
+    <InlineData(DialogResult.Yes, "Solution.Close(False)|Solution.Open(/tmp/a.sln)|ExecuteCommand(Build.BuildSolution)")>
+    <InlineData(DialogResult.No, "Solution.Close(False)|Solution.Open(/tmp/a.sln)")>
     <InlineData(DialogResult.Cancel, "")>
     Public Sub ReloadProjectsDoesWhatTheDialogIsAnswered(ByVal result As DialogResult, ByVal calls As String)
         Dim site As Site = Start("/tmp/a.sln")
