@@ -80,7 +80,6 @@ Public Class MacroTests
         Assert.All(objects(), AddressOf Assert.NotNull)
         host.Shutdown()
         Assert.All(objects(), AddressOf Assert.Null)
-        host.Shutdown()
     End Sub
 
     <Fact>
